@@ -1119,12 +1119,12 @@ namespace SID_STAR
 
         /// <summary>
         /// Shows a decimal-degree value as D° MM' SS" hh, where hh is hundredths of a second. This
-        /// runs only for columns other than index 1, and only in sexagesimal mode. The cell value
-        /// is cast to double, so any column that reaches this code must hold a double.
+        /// runs only for columns other than index 0, the name, and only in sexagesimal mode. The
+        /// cell value is cast to double, so any column that reaches this code must hold a double.
         /// </summary>
         private void pointsDataGrid_CellFormatting(object sender, DataGridViewCellFormattingEventArgs e)
         {
-            if (e.ColumnIndex != 1 && sexRadioButton.Checked)
+            if (e.ColumnIndex != 0 && sexRadioButton.Checked)
             {
                 double orig = (double)e.Value;
                 // The parts are worked out from the absolute value, and the sign is added back
@@ -1180,7 +1180,7 @@ namespace SID_STAR
                 Text = "* SID/STAR";
                 modified = true;
             }
-            if (e.ColumnIndex != 1 && sexRadioButton.Checked) {
+            if (e.ColumnIndex != 0 && sexRadioButton.Checked) {
                 string text = e.Value.ToString();
                 Regex regex = new Regex("\\d+");
                 MatchCollection col = regex.Matches(text);
