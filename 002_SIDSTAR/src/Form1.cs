@@ -1481,6 +1481,7 @@ namespace SID_STAR
                                 }
                                 break;
                             case System.Windows.Forms.DialogResult.Ignore:
+                                airports[airports.IndexOf(currentAirport)] = newAirport;
                                 currentAirport = newAirport;
                                 break;
                             case System.Windows.Forms.DialogResult.Cancel:
