@@ -327,6 +327,10 @@ public class Form1Tests : IDisposable
         Assert.Equal(new[] { "AGAVA", "ABLAN", "OLDPT", "WA411", "WA412" }, Column("pointsDataGrid", 0));
         Assert.Equal("53° 15' 00\" 00", Column("pointsDataGrid", 1)[2]);
         Assert.Equal("* SID/STAR", form.Text);
+        Click("pointsListButton");
+        Assert.False(list.Visible);
+        C<ToolStripMenuItem>("databaseToolStripMenuItem").PerformClick();
+        Assert.True(list.Visible);
     }
 
     [Fact]
