@@ -13,9 +13,9 @@ Public Class Form1
         Dim myFolder As New FolderBrowserDialog()
         myFolder.ShowNewFolderButton = False
         myFolder.RootFolder = Environment.SpecialFolder.Desktop
-        myFolder.ShowDialog()
-        ' The chosen folder is stored with the PTT_KLN90B subfolder appended. All input files are
-        ' read from there.
+        ' A cancelled dialog keeps the folder stored before. The chosen folder is stored with the
+        ' PTT_KLN90B subfolder appended. All input files are read from there.
+        If myFolder.ShowDialog() <> DialogResult.OK Then Exit Sub
         KLNPath = myFolder.SelectedPath & "\PTT_KLN90B"
         My.Settings.fsroot = KLNPath
         My.Settings.Save()
@@ -28,7 +28,7 @@ Public Class Form1
 
         Dim folder As New FolderBrowserDialog()
         folder.ShowNewFolderButton = False
-        folder.ShowDialog()
+        If folder.ShowDialog() <> DialogResult.OK Then Exit Sub
         DestinationPath = folder.SelectedPath
         TextBox2.Text = DestinationPath
 

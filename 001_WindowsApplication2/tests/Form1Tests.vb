@@ -59,6 +59,9 @@ Public Class Form1Tests
         Assert.Equal({"FS2004 Path: Path stored" & vbCr & fs & "\PTT_KLN90B"}, said)
         WindowsApplication2.My.MySettings.Default.Reload()
         Assert.Equal(fs & "\PTT_KLN90B", WindowsApplication2.My.MySettings.Default.fsroot)
+        Assert.Empty(Answer(Sub() form.BrowseForFSRootFolderToolStripMenuItem.PerformClick()))
+        WindowsApplication2.My.MySettings.Default.Reload()
+        Assert.Equal(fs & "\PTT_KLN90B", WindowsApplication2.My.MySettings.Default.fsroot)
     End Sub
 
     <Fact>
@@ -70,6 +73,8 @@ Public Class Form1Tests
         form.TextBox2.Text = fs
         Assert.Equal(fs, form.DestinationPath)
         Assert.Equal(fs, WindowsApplication2.My.MySettings.Default.target)
+        Answer(Sub() form.Button3.PerformClick())
+        Assert.Equal(fs, form.TextBox2.Text)
     End Sub
 
     <Fact>
