@@ -122,34 +122,35 @@ Public Class Form1
 
                 strFile = KLNPath & "\wpNavFIX.txt"
 
-                Dim MyNavFixFile As Object = New System.IO.StreamReader(strFile)
+                Using MyNavFixFile As New System.IO.StreamReader(strFile)
 
-                While Not MyNavFixFile.EndOfStream
-                    Try
-                        Dim Line As String = MyNavFixFile.ReadLine()
-                        If Not Line.StartsWith(";") Then
-                            Dim row As DataRow = tblKLN90B.NewRow()
-                            With row
-                                .Item("index") = Pointer
-                                ' Fixed-column layout: identifier in columns 0-5, latitude in
-                                ' 29-38, longitude in 39-49. Lines starting with ";" are comments
-                                ' and are skipped.
-                                .Item("longitude") = "Lon=[" & Trim(Line.Substring(39, 11)) & "]"
-                                .Item("latitude") = "Lat=[" & Trim(Line.Substring(29, 10)) & "]"
-                                .Item("icaoID") = "ICAO_ID=[" & Trim(Line.Substring(0, 6)) & "]"
-                                .Item("regionID") = ""
-                                .Item("tail") = ""
-                                .Item("RoughLocation") = Trim(Line.Substring(39, 11)).Substring(0, 3) & Trim(Line.Substring(29, 10)).Substring(0, 3)
-                            End With
+                    While Not MyNavFixFile.EndOfStream
+                        Try
+                            Dim Line As String = MyNavFixFile.ReadLine()
+                            If Not Line.StartsWith(";") And Line.Length >= 50 Then
+                                Dim row As DataRow = tblKLN90B.NewRow()
+                                With row
+                                    .Item("index") = Pointer
+                                    ' Fixed-column layout: identifier in columns 0-5, latitude in
+                                    ' 29-38, longitude in 39-49. Lines starting with ";" are comments
+                                    ' and, like lines too short to hold all three, are skipped.
+                                    .Item("longitude") = "Lon=[" & Trim(Line.Substring(39, 11)) & "]"
+                                    .Item("latitude") = "Lat=[" & Trim(Line.Substring(29, 10)) & "]"
+                                    .Item("icaoID") = "ICAO_ID=[" & Trim(Line.Substring(0, 6)) & "]"
+                                    .Item("regionID") = ""
+                                    .Item("tail") = ""
+                                    .Item("RoughLocation") = Trim(Line.Substring(39, 11)).Substring(0, 3) & Trim(Line.Substring(29, 10)).Substring(0, 3)
+                                End With
 
-                            tblKLN90B.Rows.Add(row)
-                            Pointer = Pointer + 1
-                        End If
+                                tblKLN90B.Rows.Add(row)
+                                Pointer = Pointer + 1
+                            End If
 
-                    Catch ex As FileIO.MalformedLineException
-                        MsgBox("Line " & ex.Message & "is not valid and will be skipped.")
-                    End Try
-                End While
+                        Catch ex As FileIO.MalformedLineException
+                            MsgBox("Line " & ex.Message & "is not valid and will be skipped.")
+                        End Try
+                    End While
+                End Using
                 '--------Done------------
             End If
 

@@ -98,6 +98,7 @@ Public Class Form1Tests
     Public Sub V5_update_with_Format_2_reads_the_fixed_columns_of_wpNavFIX()
         Open(fs & "\PTT_KLN90B", destination)
         form.RadioButton2.Checked = True
+        IO.File.AppendAllText(Path.Combine(fs, "PTT_KLN90B", "wpNavFIX.txt"), vbCrLf)
         Update()
         Assert.Equal({"Lon=[020.900000] Lat=[052.100000] ICAO_ID=[ABLAN] REGION_ID=[EP] TYPE=[1] SUB_TYPE=[RNAV]",
                       "Lon=[019.400000] Lat=[053.200000] ICAO_ID=[DEXOL] REGION_ID=[EP] TYPE=[3]",
