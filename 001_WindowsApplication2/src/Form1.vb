@@ -263,51 +263,59 @@ Public Class Form1
         End With
 
 
-        Using MyReader As New FileIO.TextFieldParser(MySUPDAT)
-            MyReader.TextFieldType = FileIO.FieldType.Delimited
-            MyReader.SetDelimiters(" ")
-            Dim y As String()
+        Try
+            Using MyReader As New FileIO.TextFieldParser(MySUPDAT)
+                MyReader.TextFieldType = FileIO.FieldType.Delimited
+                MyReader.SetDelimiters(" ")
+                Dim y As String()
 
-            While Not MyReader.EndOfData
-                Try
-                    y = MyReader.ReadFields()
+                While Not MyReader.EndOfData
+                    Try
+                        y = MyReader.ReadFields()
 
-                    If y.Length >= 3 Then
+                        If y.Length >= 3 Then
 
-                        Dim row As DataRow = tblKLN90BDAT.NewRow()
-                        With row
-                            .Item("index") = Pointer
-                            .Item("longitude") = y(0)
-                            .Item("latitude") = y(1)
-                            .Item("icaoID") = y(2)
-                            .Item("regionID") = y(3)
+                            Dim row As DataRow = tblKLN90BDAT.NewRow()
+                            With row
+                                .Item("index") = Pointer
+                                .Item("longitude") = y(0)
+                                .Item("latitude") = y(1)
+                                .Item("icaoID") = y(2)
+                                .Item("regionID") = y(3)
 
-                            Select Case y.Length
-                                Case 8
-                                    .Item("tail") = y(4) & " " & y(5) & " " & y(6) & " " & y(7)
-                                Case 7
-                                    .Item("tail") = y(4) & " " & y(5) & " " & y(6)
-                                Case 6
-                                    .Item("tail") = y(4) & " " & y(5)
-                                Case Else
-                                    .Item("tail") = y(4)
-                            End Select
+                                Select Case y.Length
+                                    Case 8
+                                        .Item("tail") = y(4) & " " & y(5) & " " & y(6) & " " & y(7)
+                                    Case 7
+                                        .Item("tail") = y(4) & " " & y(5) & " " & y(6)
+                                    Case 6
+                                        .Item("tail") = y(4) & " " & y(5)
+                                    Case Else
+                                        .Item("tail") = y(4)
+                                End Select
 
-                            .Item("RoughLocation") = y(0).Substring(5, 3) & y(1).Substring(5, 3)
+                                .Item("RoughLocation") = y(0).Substring(5, 3) & y(1).Substring(5, 3)
 
-                        End With
+                            End With
 
-                        Pointer = Pointer + 1
+                            Pointer = Pointer + 1
 
-                        tblKLN90BDAT.Rows.Add(row)
-                    End If
-                Catch ex As FileIO.MalformedLineException
-                    MsgBox("Line " & ex.Message & "is not valid and will be skipped.")
-                End Try
+                            tblKLN90BDAT.Rows.Add(row)
+                        End If
+                    Catch ex As FileIO.MalformedLineException
+                        MsgBox("Line " & ex.Message & "is not valid and will be skipped.")
+                    End Try
 
-            End While
+                End While
 
-        End Using
+            End Using
+        Catch ex7 As System.IO.FileNotFoundException
+
+            MsgBox("Browse for FS9 root folder PTT_SUP.DAT file not found!!", MsgBoxStyle.Exclamation, "File missing")
+            PBar1.Value = 1
+            PBar1.Show()
+            Exit Sub
+        End Try
 
         PBar1.PerformStep()
 

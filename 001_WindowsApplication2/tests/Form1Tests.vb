@@ -111,6 +111,8 @@ Public Class Form1Tests
         Open(fs & "\PTT_KLN90B", "")
         Assert.Equal({"Fill all the Fields!: Select FS9 root Folder and Destination Folder"}, Update())
         form.TextBox2.Text = destination
+        IO.File.Delete(Path.Combine(fs, "PTT_KLN90B", "PTT_SUP.DAT"))
+        Assert.Equal({"File missing: Browse for FS9 root folder PTT_SUP.DAT file not found!!"}, Update())
         IO.File.Delete(Path.Combine(fs, "PTT_KLN90B", "PTT_WPT.DAT"))
         Assert.Equal({"File missing:  Browse for FS9 root folder PTT_WPT.DAT file not found!!"}, Update())
         form.KLNPath = fs & "\missing"
