@@ -718,12 +718,13 @@ namespace SID_STAR
 
         /// <summary>
         /// Inserts the stored point selected in the points list below the current waypoint, or at
-        /// the top if there is no current waypoint. The arguments are never used, so the Enter-key
+        /// the top if there is no current waypoint. Nothing happens without a current procedure or
+        /// a current row in the points list. The arguments are never used, so the Enter-key
         /// handlers pass null.
         /// </summary>
         private void pointsListView_CellDoubleClick(object sender, DataGridViewCellEventArgs e)
         {
-            if (currentAirport == null)
+            if (currentAirport == null || dataGrid.CurrentRow == null || pointsList.ListView.CurrentRow == null)
                 return;
             int index = 0;
             if (pointsDataGrid.CurrentRow != null)

@@ -324,6 +324,8 @@ public class Form1Tests : IDisposable
         Ui.Call(list.SelectionTextBox, "OnKeyPress", new KeyPressEventArgs('\r'));
         list.ListView.CurrentCell = list.ListView.Rows[0].Cells[0];
         Ui.Call(list.ListView, "OnCellDoubleClick", new DataGridViewCellEventArgs(0, 0));
+        list.ListView.CurrentCell = null;
+        Ui.Call(list.SelectionTextBox, "OnKeyPress", new KeyPressEventArgs('\r'));
         Assert.Equal(new[] { "AGAVA", "ABLAN", "OLDPT", "WA411", "WA412" }, Column("pointsDataGrid", 0));
         Assert.Equal("53° 15' 00\" 00", Column("pointsDataGrid", 1)[2]);
         Assert.Equal("* SID/STAR", form.Text);
