@@ -734,9 +734,8 @@ namespace SID_STAR
             Point p = pointsList.Points[pointsList.ListView.CurrentRow.Index];
             BindingList<Point> points = (BindingList<Point>)pointsDataGrid.DataSource;
             points.Insert(index, p);
-            // Selecting a cell of the new row makes it the current row, so the next insert goes
-            // below it.
-            pointsDataGrid.Rows[index].Cells[1].Selected = true;
+            // A cell of the new row becomes the current cell, so the next insert goes below it.
+            pointsDataGrid.CurrentCell = pointsDataGrid.Rows[index].Cells[1];
             pointsDataGrid.Select();
             Text = "* SID/STAR";
             modified = true;
@@ -971,7 +970,7 @@ namespace SID_STAR
             Procedure p = new Procedure("NEW", "0");
             BindingList<Procedure> procs = (BindingList<Procedure>)dataGrid.DataSource;
             procs.Insert(index, p);
-            dataGrid.Rows[index].Cells[1].Selected = true;
+            dataGrid.CurrentCell = dataGrid.Rows[index].Cells[1];
             dataGrid.Select();
             ptDelButton.Enabled = true;
             ptNewButton.Enabled = true;
@@ -1008,8 +1007,8 @@ namespace SID_STAR
             if (dataGrid.CurrentRow != null)
             {
                 int position = dataGrid.CurrentRow.Index;
-                // Swaps with the previous row and moves the selection with the item, keeping the
-                // same column.
+                // Swaps with the previous row and moves the current cell with the item, keeping
+                // the same column.
                 if (position > 0)
                 {
                     Text = "* SID/STAR";
@@ -1018,7 +1017,7 @@ namespace SID_STAR
                     Procedure temp = procs[position];
                     procs[position] = procs[position - 1];
                     procs[position - 1] = temp;
-                    dataGrid.Rows[position - 1].Cells[dataGrid.CurrentCell.ColumnIndex].Selected = true;
+                    dataGrid.CurrentCell = dataGrid.Rows[position - 1].Cells[dataGrid.CurrentCell.ColumnIndex];
                 }
             }
         }
@@ -1037,7 +1036,7 @@ namespace SID_STAR
                     Procedure temp = procs[position];
                     procs[position] = procs[position + 1];
                     procs[position + 1] = temp;
-                    dataGrid.Rows[position + 1].Cells[dataGrid.CurrentCell.ColumnIndex].Selected = true;
+                    dataGrid.CurrentCell = dataGrid.Rows[position + 1].Cells[dataGrid.CurrentCell.ColumnIndex];
                 }
             }
         }
@@ -1065,7 +1064,7 @@ namespace SID_STAR
             Point p = new Point("FIX", 0, 0);
             BindingList<Point> points = (BindingList<Point>)pointsDataGrid.DataSource;
             points.Insert(index, p);
-            pointsDataGrid.Rows[index].Cells[1].Selected = true;
+            pointsDataGrid.CurrentCell = pointsDataGrid.Rows[index].Cells[1];
             pointsDataGrid.Select();
             Text = "* SID/STAR";
             modified = true;
@@ -1095,7 +1094,7 @@ namespace SID_STAR
                     Point temp = points[position];
                     points[position] = points[position - 1];
                     points[position - 1] = temp;
-                    pointsDataGrid.Rows[position - 1].Cells[pointsDataGrid.CurrentCell.ColumnIndex].Selected = true;
+                    pointsDataGrid.CurrentCell = pointsDataGrid.Rows[position - 1].Cells[pointsDataGrid.CurrentCell.ColumnIndex];
                 }
             }
         }
@@ -1113,7 +1112,7 @@ namespace SID_STAR
                     Point temp = points[position];
                     points[position] = points[position + 1];
                     points[position + 1] = temp;
-                    pointsDataGrid.Rows[position + 1].Cells[pointsDataGrid.CurrentCell.ColumnIndex].Selected = true;
+                    pointsDataGrid.CurrentCell = pointsDataGrid.Rows[position + 1].Cells[pointsDataGrid.CurrentCell.ColumnIndex];
                 }
             }
         }

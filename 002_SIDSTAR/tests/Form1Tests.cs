@@ -142,18 +142,17 @@ public class Form1Tests : IDisposable
         Assert.Equal("* SID/STAR", form.Text);
         Click("procNewButton");
         Assert.Equal(new[] { "LOLS1G", "NEW", "SOXE2K" }, Column("dataGrid", 0));
-        Select("dataGrid", 1);
         Click("procDownButton");
         Assert.Equal(new[] { "LOLS1G", "SOXE2K", "NEW" }, Column("dataGrid", 0));
-        Select("dataGrid", 1);
         Click("procUpButton");
-        Assert.Equal(new[] { "SOXE2K", "LOLS1G", "NEW" }, Column("dataGrid", 0));
-        Select("dataGrid", 0);
+        Click("procUpButton");
+        Assert.Equal(new[] { "NEW", "LOLS1G", "SOXE2K" }, Column("dataGrid", 0));
+        Select("dataGrid", 2);
         Click("procDelButton");
-        Assert.Equal(new[] { "LOLS1G", "NEW" }, Column("dataGrid", 0));
-        Edit("dataGrid", 1, 0, "ABC1D");
-        Assert.Equal(new[] { "LOLS1G", "ABC1D" }, Column("dataGrid", 0));
-        Assert.Equal(new[] { "11", "0" }, Column("dataGrid", 1));
+        Assert.Equal(new[] { "NEW", "LOLS1G" }, Column("dataGrid", 0));
+        Edit("dataGrid", 0, 0, "ABC1D");
+        Assert.Equal(new[] { "ABC1D", "LOLS1G" }, Column("dataGrid", 0));
+        Assert.Equal(new[] { "0", "11" }, Column("dataGrid", 1));
     }
 
     [Fact]
@@ -164,12 +163,11 @@ public class Form1Tests : IDisposable
         Select("pointsDataGrid", 0);
         Click("ptNewButton");
         Assert.Equal(new[] { "AGAVA", "FIX", "WA411", "WA412" }, Column("pointsDataGrid", 0));
-        Select("pointsDataGrid", 1);
         Click("ptDownButton");
+        Click("ptDownButton");
+        Click("ptUpButton");
         Select("pointsDataGrid", 0);
         Click("ptDelButton");
-        Select("pointsDataGrid", 0);
-        Click("ptUpButton");
         Assert.Equal(new[] { "WA411", "FIX", "WA412" }, Column("pointsDataGrid", 0));
         Edit("pointsDataGrid", 1, 0, "WA413");
         Edit("pointsDataGrid", 1, 1, "-52 30 15 5");
@@ -326,8 +324,8 @@ public class Form1Tests : IDisposable
         Ui.Call(list.ListView, "OnCellDoubleClick", new DataGridViewCellEventArgs(0, 0));
         list.ListView.CurrentCell = null;
         Ui.Call(list.SelectionTextBox, "OnKeyPress", new KeyPressEventArgs('\r'));
-        Assert.Equal(new[] { "AGAVA", "ABLAN", "OLDPT", "WA411", "WA412" }, Column("pointsDataGrid", 0));
-        Assert.Equal("53° 15' 00\" 00", Column("pointsDataGrid", 1)[2]);
+        Assert.Equal(new[] { "AGAVA", "OLDPT", "ABLAN", "WA411", "WA412" }, Column("pointsDataGrid", 0));
+        Assert.Equal("53° 15' 00\" 00", Column("pointsDataGrid", 1)[1]);
         Assert.Equal("* SID/STAR", form.Text);
         Click("pointsListButton");
         Assert.False(list.Visible);
