@@ -1449,6 +1449,8 @@ namespace SID_STAR
                 }
                 else
                 {
+                    List<Airport> shownAirports = airports;
+                    Airport shownAirport = currentAirport;
                     airports = FileManager.load(newAirport.icao, path, out currentAirport);
                     if (currentAirport != null)
                     {
@@ -1485,6 +1487,10 @@ namespace SID_STAR
                                 currentAirport = newAirport;
                                 break;
                             case System.Windows.Forms.DialogResult.Cancel:
+                                // The airport shown before stays the one that edits and saves
+                                // go to.
+                                airports = shownAirports;
+                                currentAirport = shownAirport;
                                 return;
                         }
                     }

@@ -269,8 +269,12 @@ public class Form1Tests : IDisposable
     public void S10_import_into_an_existing_airport_adds_cleans_or_cancels()
     {
         Open();
+        Load("EPWA");
         Menu("importProceduresToolStripMenuItem", Apt("EPWA", "LOLS1G", "29"), DialogResult.Cancel);
+        Click("ptNewButton");
+        Click("saveButton");
         Assert.Equal(new[] { "LOLS1G 29 WA290", "SOXE2K 15 WA150", "AGAV2W 33 AGAVA" }, Saved("EPWA"));
+        Assert.Contains("Name=[FIX]", File.ReadAllText(DataFile));
         Menu("importProceduresToolStripMenuItem", Apt("EPWA", "LOLS1G", "29"), DialogResult.Yes);
         Assert.Equal(new[] { "SOXE2K 15 WA150", "LOLS1G 29 IMPRT", "AGAV2W 33 AGAVA" }, Saved("EPWA"));
         Menu("importProceduresToolStripMenuItem", Apt("EPWA", "NEW1A", "11"), DialogResult.Ignore);
