@@ -1361,7 +1361,7 @@ namespace SID_STAR
         private void createNewAirportToolStripMenuItem_Click(object sender, EventArgs e)
         {
             // Does nothing when no folder is set or when the user cancels the save prompt.
-            if (path == "" || !askForSave()) return;
+            if (string.IsNullOrEmpty(path) || !askForSave()) return;
             CreateDialog dialog = new CreateDialog();
             if (dialog.ShowDialog(this) == DialogResult.OK)
             {
@@ -1434,7 +1434,7 @@ namespace SID_STAR
 
         private void importProceduresToolStripMenuItem_Click(object sender, EventArgs e)
         {
-            if (path == "" || !askForSave()) return;
+            if (string.IsNullOrEmpty(path) || !askForSave()) return;
             ImportDialog idialog = new ImportDialog();
             OpenFileDialog dialog = new OpenFileDialog();
             dialog.DefaultExt = "apt";
