@@ -53,11 +53,8 @@ Public Class Form1
         Dim i As Integer = 0
         Dim index As Integer
         Dim Pointer As Integer = 0
-        Dim b As Integer = 0
-        Dim d As Integer = 0
         Dim ICAOID, strFile As String
         Dim tblKLN90B As DataTable
-        Dim strCommandTextKLN90B As String
 
         '-----------------------------------------
         '--------Open KLN90B waypoints-----------
@@ -154,7 +151,7 @@ Public Class Form1
                 '--------Done------------
             End If
 
-        Catch ex5 As System.IO.FileNotFoundException
+        Catch ex As System.IO.FileNotFoundException
 
             MsgBox("The new AIRAC waypoints file not found!!" & vbCr & "Use the menu option to select FS Root Directory", MsgBoxStyle.Exclamation, "File missing")
             ' Resets the progress bar and stops before any output file is created.
@@ -238,7 +235,7 @@ Public Class Form1
                 End While
                 '------Done---------
             End Using
-        Catch ex6 As System.IO.FileNotFoundException
+        Catch ex As System.IO.FileNotFoundException
 
             MsgBox(" Browse for FS9 root folder PTT_WPT.DAT file not found!!", MsgBoxStyle.Exclamation, "File missing")
             PBar1.Value = 1
@@ -309,7 +306,7 @@ Public Class Form1
                 End While
 
             End Using
-        Catch ex7 As System.IO.FileNotFoundException
+        Catch ex As System.IO.FileNotFoundException
 
             MsgBox("Browse for FS9 root folder PTT_SUP.DAT file not found!!", MsgBoxStyle.Exclamation, "File missing")
             PBar1.Value = 1
@@ -500,7 +497,7 @@ Public Class Form1
             Next
             ' Trailer line: the waypoint count in hex, padded to 8 digits. For example, 300 rows
             ' give "0000012C".
-            str = (Hex(tblKLN90B.Rows.Count)).ToString.PadLeft(8, "0")
+            str = Hex(tblKLN90B.Rows.Count).PadLeft(8, "0")
             myFile.WriteLine(str)
 
 
