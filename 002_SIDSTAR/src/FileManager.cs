@@ -14,7 +14,7 @@ namespace SID_STAR {
         /// Line-by-line reader that relies on the exact layout Airport.ToString writes: header,
         /// count, SID blocks, then STAR blocks.
         /// </summary>
-        public static List<Airport> load2(string name, string path, out Airport currentAirport)
+        public static List<Airport> loadByLines(string name, string path, out Airport currentAirport)
         {
             currentAirport = null;
             FileStream stream;
@@ -24,7 +24,7 @@ namespace SID_STAR {
                 // two characters throws here.
                 stream = new FileStream(path + "KLN_sid_star_" + name.Substring(0, 2) + ".dat", FileMode.Open, FileAccess.Read);
             }
-            catch (Exception e)
+            catch (Exception)
             {
                 return null;
             }
@@ -103,7 +103,7 @@ namespace SID_STAR {
             {
                 stream = new FileStream(path + "KLN_sid_star_" + name.Substring(0, 2) + ".dat", FileMode.Open, FileAccess.Read);
             }
-            catch (Exception e) {
+            catch (Exception) {
                 return null;
             }
             StreamReader reader = new StreamReader(stream);
@@ -116,9 +116,9 @@ namespace SID_STAR {
             Regex rnwMatcher = new Regex("(?<=RNW=)[\\d\\w]+");
             // Needs CRLF after the id, which Airport.ToString always writes.
             Regex idMatcher = new Regex("(?<=Id=).+(?=\\r\\n)", RegexOptions.Multiline);
-            string[] prfs = procSplitter.Split(input);
+            string[] procs = procSplitter.Split(input);
             List<Airport> result = new List<Airport>();
-            foreach (string proc in prfs) {
+            foreach (string proc in procs) {
                 MatchCollection points = pointMatcher.Matches(proc);
                 if (points.Count > 0) {
                     string currentIcao, currentProcType;
@@ -189,9 +189,9 @@ namespace SID_STAR {
             }
             FileStream stream = new FileStream(path + "KLN_sid_star_" + name.Substring(0, 2) + ".dat", FileMode.Create, FileAccess.Write);
             StreamWriter writer = new StreamWriter(stream);
-            foreach(Airport op in airports)
+            foreach(Airport airport in airports)
             {
-                writer.Write(op.ToString());
+                writer.Write(airport.ToString());
             }
             writer.Flush();
             writer.Close();
@@ -226,11 +226,11 @@ namespace SID_STAR {
             Regex pointMatcher = new Regex("Name=\\[(.+)\\]\\sLat=\\[([-\\d\\.]+)\\]\\sLon=\\[([-\\d\\.]+)");
             Regex rnwMatcher = new Regex("(?<=RNW=)[\\d\\w]+");
             Regex idMatcher = new Regex("(?<=Id=).+(?=\\r\\n)", RegexOptions.Multiline);
-            string[] prfs = procSplitter.Split(input);
+            string[] procs = procSplitter.Split(input);
             // The code comes from the first chunk, which is the file's first header; an empty file
             // throws here.
-            result.icao = prfs[0][4] == '_' ? prfs[0].Substring(1, 3) : prfs[0].Substring(1, 4);
-            foreach (string proc in prfs)
+            result.icao = procs[0][4] == '_' ? procs[0].Substring(1, 3) : procs[0].Substring(1, 4);
+            foreach (string proc in procs)
             {
                 MatchCollection points = pointMatcher.Matches(proc);
                 if (points.Count > 0)
@@ -353,7 +353,7 @@ namespace SID_STAR {
                     sb.AppendFormat("Point{0:D2}=Name=[{1}] Lat=[{2:F6}] Lon=[{3:F6}]\r\n", n++, p.Name, p.Lat, p.Lon);
                 }
                 // The runway is written after the waypoints for STARs but before them for SIDs;
-                // load2 depends on this order.
+                // loadByLines depends on this order.
                 sb.Append("RNW=" + proc.Rnw + "\r\n");
             }
             return sb.ToString();
