@@ -1,7 +1,7 @@
 Imports WindowsApplication2
 
 ''' <summary>
-''' The jobs V1-V6, through Form1 and its own handlers, on a copy of the FS2004 stand-in.
+''' What the waypoint update does, through Form1 and its own handlers, on a copy of the FS2004 stand-in.
 ''' </summary>
 Public Class Form1Tests
     Implements IDisposable
@@ -35,7 +35,7 @@ Public Class Form1Tests
     End Function
 
     <Fact>
-    Public Sub V1_the_application_framework_opens_Form1_and_a_restart_keeps_folder_and_destination()
+    Public Sub The_application_framework_opens_Form1_and_a_restart_keeps_folder_and_destination()
         Dim main As Form1 = WindowsApplication2.My.MyProject.Forms.Form1
         Dim formatOne As Boolean
         AddHandler main.Shown, Sub()
@@ -53,7 +53,7 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
-    Public Sub V2_the_menu_stores_the_chosen_folder_at_once()
+    Public Sub The_menu_stores_the_chosen_folder_at_once()
         Open(Nothing, "")
         Dim said = Answer(Sub() form.BrowseForFSRootFolderToolStripMenuItem.PerformClick(), fs, DialogResult.OK)
         Assert.Equal({"FS2004 Path: Path stored" & vbCr & fs & "\PTT_KLN90B"}, said)
@@ -65,7 +65,7 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
-    Public Sub V3_the_destination_comes_from_the_folder_dialog_or_from_typing()
+    Public Sub The_destination_comes_from_the_folder_dialog_or_from_typing()
         Open(Nothing, "")
         Answer(Sub() form.Button3.PerformClick(), destination)
         Assert.Equal(destination, form.TextBox2.Text)
@@ -78,7 +78,7 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
-    Public Sub V4_update_with_Format_1_merges_ISEC_with_the_old_and_supplementary_waypoints()
+    Public Sub Update_with_Format_1_merges_ISEC_with_the_old_and_supplementary_waypoints()
         Open(fs & "\PTT_KLN90B", destination)
         Assert.Equal({"Done: Update Complete"}, Update())
         Assert.Equal({"Lon=[020.9000] Lat=[052.1000] ICAO_ID=[ABLAN] REGION_ID=[EP] TYPE=[1] SUB_TYPE=[RNAV]",
@@ -95,7 +95,7 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
-    Public Sub V5_update_with_Format_2_reads_the_fixed_columns_of_wpNavFIX()
+    Public Sub Update_with_Format_2_reads_the_fixed_columns_of_wpNavFIX()
         Open(fs & "\PTT_KLN90B", destination)
         form.RadioButton2.Checked = True
         IO.File.AppendAllText(Path.Combine(fs, "PTT_KLN90B", "wpNavFIX.txt"), vbCrLf)
@@ -107,7 +107,7 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
-    Public Sub V6_empty_fields_and_missing_files_are_reported_and_nothing_is_written()
+    Public Sub Empty_fields_and_missing_files_are_reported_and_nothing_is_written()
         Open(fs & "\PTT_KLN90B", "")
         Assert.Equal({"Fill all the Fields!: Select FS9 root Folder and Destination Folder"}, Update())
         form.TextBox2.Text = destination

@@ -9,7 +9,7 @@ using Xunit;
 using Point = SID_STAR.Point;
 
 /// <summary>
-/// The jobs S1-S15, through Form1 and its own handlers, on a copy of the FS2004 stand-in.
+/// What the SID/STAR window does, through Form1 and its own handlers, on a copy of the FS2004 stand-in.
 /// </summary>
 public class Form1Tests : IDisposable
 {
@@ -47,7 +47,7 @@ public class Form1Tests : IDisposable
     }
 
     [Fact]
-    public void S1_start_restores_the_folder_and_the_layout()
+    public void Start_restores_the_folder_and_the_layout()
     {
         Open();
         Assert.True(C<TextBox>("icaoTextField").Enabled);
@@ -56,7 +56,7 @@ public class Form1Tests : IDisposable
     }
 
     [Fact]
-    public void S1_start_without_a_stored_folder_offers_the_dialog_and_disables_loading()
+    public void Start_without_a_stored_folder_offers_the_dialog_and_disables_loading()
     {
         Ui.Answer(() => form = new Form1(), DialogResult.Cancel);
         Assert.False(C<TextBox>("icaoTextField").Enabled);
@@ -65,7 +65,7 @@ public class Form1Tests : IDisposable
     }
 
     [Fact]
-    public void S2_browse_accepts_a_folder_holding_Sid_Star_and_refuses_another()
+    public void Browse_accepts_a_folder_holding_Sid_Star_and_refuses_another()
     {
         Ui.Answer(() => form = new Form1(), fs);
         Assert.True(C<Button>("loadButton").Enabled);
@@ -75,7 +75,7 @@ public class Form1Tests : IDisposable
     }
 
     [Fact]
-    public void S3_load_lists_the_procedures_and_an_unknown_code_is_not_found()
+    public void Load_lists_the_procedures_and_an_unknown_code_is_not_found()
     {
         Open();
         Load("EPWA");
@@ -88,7 +88,7 @@ public class Form1Tests : IDisposable
     }
 
     [Fact]
-    public void S4_a_selected_procedure_shows_its_points_in_either_notation()
+    public void A_selected_procedure_shows_its_points_in_either_notation()
     {
         Open();
         Load("EPWA");
@@ -133,7 +133,7 @@ public class Form1Tests : IDisposable
     System.Collections.Generic.List<string> Said;
 
     [Fact]
-    public void S5_procedures_are_added_moved_deleted_and_edited()
+    public void Procedures_are_added_moved_deleted_and_edited()
     {
         Open();
         Load("EPWA");
@@ -156,7 +156,7 @@ public class Form1Tests : IDisposable
     }
 
     [Fact]
-    public void S6_points_are_added_moved_deleted_and_edited_in_either_notation()
+    public void Points_are_added_moved_deleted_and_edited_in_either_notation()
     {
         Open();
         Load("EPWA");
@@ -185,7 +185,7 @@ public class Form1Tests : IDisposable
     }
 
     [Fact]
-    public void S7_save_writes_the_change_and_the_prompt_saves_or_cancels()
+    public void Save_writes_the_change_and_the_prompt_saves_or_cancels()
     {
         Open();
         Load("EPWA");
@@ -210,7 +210,7 @@ public class Form1Tests : IDisposable
     }
 
     [Fact]
-    public void S8_create_refuses_short_codes_loads_existing_ones_and_saves_new_ones()
+    public void Create_refuses_short_codes_loads_existing_ones_and_saves_new_ones()
     {
         Open();
         Menu("createNewAirportToolStripMenuItem", Code("EP"), DialogResult.OK);
@@ -225,7 +225,7 @@ public class Form1Tests : IDisposable
     }
 
     [Fact]
-    public void S9_delete_removes_the_airport_from_its_file()
+    public void Delete_removes_the_airport_from_its_file()
     {
         Open();
         Load("EPWA");
@@ -253,7 +253,7 @@ public class Form1Tests : IDisposable
     }
 
     [Fact]
-    public void S10_import_adds_a_new_airport_and_refuses_an_unreadable_file()
+    public void Import_adds_a_new_airport_and_refuses_an_unreadable_file()
     {
         Open();
         Menu("importProceduresToolStripMenuItem", Apt("EPKK", "KK1A", "25"));
@@ -266,7 +266,7 @@ public class Form1Tests : IDisposable
     }
 
     [Fact]
-    public void S10_import_into_an_existing_airport_adds_cleans_or_cancels()
+    public void Import_into_an_existing_airport_adds_cleans_or_cancels()
     {
         Open();
         Load("EPWA");
@@ -284,7 +284,7 @@ public class Form1Tests : IDisposable
     }
 
     [Fact]
-    public void S11_export_writes_the_loaded_airport()
+    public void Export_writes_the_loaded_airport()
     {
         Open();
         Load("EPWA");
@@ -294,7 +294,7 @@ public class Form1Tests : IDisposable
     }
 
     [Fact]
-    public void S12_the_map_shows_and_draws_the_selected_procedure()
+    public void The_map_shows_and_draws_the_selected_procedure()
     {
         Open();
         Load("EPWA");
@@ -312,7 +312,7 @@ public class Form1Tests : IDisposable
     }
 
     [Fact]
-    public void S13_the_points_list_inserts_the_chosen_waypoint_below_the_current_point()
+    public void The_points_list_inserts_the_chosen_waypoint_below_the_current_point()
     {
         Open();
         Load("EPWA");
@@ -338,7 +338,7 @@ public class Form1Tests : IDisposable
     }
 
     [Fact]
-    public void S14_about_shows_the_name_and_version()
+    public void About_shows_the_name_and_version()
     {
         Open();
         Form about = null;
@@ -348,7 +348,7 @@ public class Form1Tests : IDisposable
     }
 
     [Fact]
-    public void S15_close_offers_to_save_then_writes_config_ini()
+    public void Close_offers_to_save_then_writes_config_ini()
     {
         Open();
         Load("EPWA");
